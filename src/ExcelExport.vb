@@ -895,7 +895,7 @@ Error_:
         me_SAFObject = SAFObject
         If me_SAFObject Is Nothing Then Exit Function
         ObjType = me_SAFObject.SAFType
-        ParamsValue(me_Properties, "FileMask") = SStr(safStrings.str_ExcelFiles, sTitle, sTitle) & "|" & SStr(safStrings.str_AllFiles, sTitle, sTitle)
+        ParamsValue(me_Properties, "FileMask") = SStr(safStrings.strNewExcelFileMask, sTitle, sTitle) & "|" & SStr(safStrings.str_AllFiles, sTitle, sTitle)
         ISafImpExp_SetOptions = True
         me_SAFObject = Nothing
     End Function

@@ -686,7 +686,7 @@ Public RObject As ISAFObject
                 ExportText = ""
                 PrintCount = 1
                 For i1 = 0 To uc.Count - 1
-                    ColumnText = uc.Item(i1)
+                    ColumnText = uc(i1)
                     sText = "F" & i1 + 1
 
                     ' Report object columns are always written. Other columns are written only
@@ -844,7 +844,7 @@ Err_handler:
 
         Select Case me_SAFObject.SAFType
             Case Else
-                SAFServFunctions.ParamsValue(me_Properties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.str_textAll, sScript, sScript)
+                SAFServFunctions.ParamsValue(me_Properties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.strTextFileMask, sScript, sScript)
 
         End Select
 
@@ -859,7 +859,7 @@ Err_handler:
     ''' </summary>
     Public Sub New()
         me_Properties = VB6Helper.VB6Helper.CreateParams()
-        SAFServFunctions.ParamsValue(me_Properties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.str_textAll, "", "")
+        SAFServFunctions.ParamsValue(me_Properties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.strTextFileMask, "", "")
 
         SAFServFunctions.ParamsValue(me_Properties, "Mode") = "Normal"
         SAFServFunctions.ParamsValue(me_Properties, "ErrResponse") = "Ask"
@@ -930,7 +930,7 @@ Err_handler:
         Return OUTP
     End Function
 
-    Function ImportData(ByVal SAFConnect As ISAFConnect, ByVal FileName As String) As Object
+    Function ImportData(ByVal SAFConnect As ISAFConnect, ByVal FileName As String) As Object Implements ISAFImportExportNET.ImportData
         Return Nothing
     End Function
 

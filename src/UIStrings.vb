@@ -87,6 +87,7 @@ Module UIStrings
         msg_exist
         msg_crnew
         msg_XLSNotSupported
+        str_AllFiles
         str_Last
     End Enum
 
@@ -105,6 +106,7 @@ Module UIStrings
         Map_Str(safStrings.strExcelFileMask, "MS Excel 97-2003 (*%s.xls)|*%s.xls", "MS Excel 1997-2003 (*%s.xls)|*%s.xls")
         Map_Str(safStrings.strNewExcelFileMask, "MS Excel 2007 and newer  (*%s.xlsx)|*%s.xlsx", "MS Excel 2007 ja uuem (*%s.xlsx)|*%s.xlsx")
         Map_Str(safStrings.strTextFileMask, "Text file (*%s.txt;*%s.csv)|*%s.txt;*%s.csv", "Teksti fail (*%s.txt;*%s.csv)|*%s.txt;*%s.csv")
+        Map_Str(safStrings.str_AllFiles, "All files (*.*)|*.*", "Kõik failid (*.*)|*.*")
         Map_Str(safStrings.strYes, "Yes", "Jah")
         Map_Str(safStrings.strNo, "No", "Ei")
         Map_Str(safStrings.str_Templates, "Templates", "Maketid")

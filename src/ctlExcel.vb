@@ -104,9 +104,9 @@ Partial Public Class ctlExcel
     End Property
 
 
-    <ComponentModel.Browsable(False), _
-         ComponentModel.DesignerSerializationVisibility( _
-           ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    <System.ComponentModel.Browsable(False), _
+         System.ComponentModel.DesignerSerializationVisibility( _
+           System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
        Public Property LinkAttributes() As LinkAttributeEnum
         Get
             ' Only the three link bits are read. The setter clears them and ORs in Value, leaving
@@ -118,9 +118,9 @@ Partial Public Class ctlExcel
         End Set
     End Property
 
-    <ComponentModel.Browsable(False), _
-         ComponentModel.DesignerSerializationVisibility( _
-           ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    <System.ComponentModel.Browsable(False), _
+         System.ComponentModel.DesignerSerializationVisibility( _
+           System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
        Public Property ReturnID() As Boolean
         Get
             ReturnID = ((mFlags And enuFPickerFlags.efpShowID) <> 0)
@@ -134,18 +134,18 @@ Partial Public Class ctlExcel
         End Set
     End Property
 
-    <ComponentModel.Browsable(False), _
-         ComponentModel.DesignerSerializationVisibility( _
-           ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    <System.ComponentModel.Browsable(False), _
+         System.ComponentModel.DesignerSerializationVisibility( _
+           System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
        Public ReadOnly Property Canceled() As Boolean
         Get
             Canceled = (mCanceled)
         End Get
     End Property
 
-    <ComponentModel.Browsable(False), _
-         ComponentModel.DesignerSerializationVisibility( _
-           ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    <System.ComponentModel.Browsable(False), _
+         System.ComponentModel.DesignerSerializationVisibility( _
+           System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
        Public WriteOnly Property DataOB() As SAFTypeLibNET.ISAFObject
         Set(ByVal Value As SAFTypeLibNET.ISAFObject)
             mDataOB = Value
@@ -161,9 +161,9 @@ Partial Public Class ctlExcel
         End Set
     End Property
 
-    <ComponentModel.Browsable(False), _
-         ComponentModel.DesignerSerializationVisibility( _
-           ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    <System.ComponentModel.Browsable(False), _
+         System.ComponentModel.DesignerSerializationVisibility( _
+           System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
        Public Property RObject() As SAFTypeLibNET.ISAFObject
         Get
             Return (mRObject)
@@ -173,9 +173,9 @@ Partial Public Class ctlExcel
         End Set
     End Property
 
-    <ComponentModel.Browsable(False), _
-         ComponentModel.DesignerSerializationVisibility( _
-           ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    <System.ComponentModel.Browsable(False), _
+         System.ComponentModel.DesignerSerializationVisibility( _
+           System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
        Default Public ReadOnly Property [ListItemTag]  (ByVal index As Integer) As String
         Get
             ' index is the row position. The value is the dotted field path that AddToList stored
@@ -202,9 +202,9 @@ Partial Public Class ctlExcel
         End Set
     End Property
 
-    <ComponentModel.Browsable(False), _
-         ComponentModel.DesignerSerializationVisibility( _
-           ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    <System.ComponentModel.Browsable(False), _
+         System.ComponentModel.DesignerSerializationVisibility( _
+           System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
        Public ReadOnly Property Count() As Integer
         Get
             Count = lvwList.Items.Count

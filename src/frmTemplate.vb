@@ -295,7 +295,7 @@ aSafExit:
 
                 ' The file's table name is translated from English into the dialog language for
                 ' the message.
-                mCallback.MsgBox(1, SStr(safStrings.msg_InvalidTableforTemplate, mServer.Translate(mDVItem.SubItems.Item("Table").Value, SAFLanguageEnum.SAFENU, SAFLang)), 16 + 16 + 16, "", "", 0)
+                mCallback.MsgBox(1, SStr(safStrings.msg_WrongTable, mServer.Translate(mDVItem.SubItems.Item("Table").Value, SAFLanguageEnum.SAFENU, SAFLang)), 16 + 16 + 16, "", "", 0)
                 GoTo aSafExit
 
             End If

@@ -327,7 +327,7 @@ On Error Resume Next
 		mItem = mItems.Add("Fields")
 		mItem.SubItems.Add("Count", ctlExcel1.Count)
 		For iCount = 1 To ctlExcel1.Count
-			mItem.SubItems.Add("F" & iCount, ctlExcel1.Item(iCount - 1))
+			mItem.SubItems.Add("F" & iCount, ctlExcel1(iCount - 1))
 			mIt = mItems.Add("F" & iCount)
 			mIt.SubItems.Add("Name", ctlExcel1.ListItem(iCount - 1, 0))
 			mIt.SubItems.Add("Value", ctlExcel1.ListItem(iCount - 1, 1))

@@ -231,7 +231,7 @@ SKIP:
 		On Error Resume Next
 		' Option Compare Text makes these name checks case-insensitive.
 		If TableName = "WRPerson" Or TableName = "ERPerson" Or TableName = "GRARTCOMPLETION" Then
-			SetFlags = ctlExcel.enuFPickerFlags.efpLinkN3 Or ctlExcel.enuFPickerFlags.efpLinkN5
+			SetFlags = ctlExcel.enuFPickerFlags.efpLinkN1 Or ctlExcel.enuFPickerFlags.efpLink11
 			Exit Function
 		End If
 
