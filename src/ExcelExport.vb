@@ -610,15 +610,15 @@ next_line:
                     For i = 0 To nFields
 
                         If InStr(saFields(i), ".Argument", vbTextCompare) > 0 Then
-                            F2 = "[F" & i & "]"
+                            F2 = "F" & i
                         End If
 
                         If InStr(saFields(i), ".Condition", vbTextCompare) > 0 Then
-                            F3 = "[F" & i & "]"
+                            F3 = "F" & i
                         End If
 
                         If InStr(saFields(i), ".Field", vbTextCompare) > 0 Then
-                            F1 = "[F" & i & "]"
+                            F1 = "F" & i
                         End If
 
                         If InStr(1, saFields(i), "sum(", vbTextCompare) > 0 Then

@@ -577,15 +577,15 @@ Public RObject As ISAFObject
 
                     For i1 = 0 To FieldMax
                         If InStr(a1(i1), ".Argument", CompareMethod.Text) > 0 Then
-                            s = "[F" & i1 & "]"
+                            s = "F" & i1
                         End If
 
                         If InStr(a1(i1), ".Condition", CompareMethod.Text) > 0 Then
-                            t = "[F" & i1 & "]"
+                            t = "F" & i1
                         End If
 
                         If InStr(a1(i1), ".Field", CompareMethod.Text) > 0 Then
-                            v = "[F" & i1 & "]"
+                            v = "F" & i1
                         End If
                         If InStr(1, a1(i1), "sum(") > 0 Then
                             isRowSum = True

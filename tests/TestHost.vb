@@ -101,7 +101,7 @@ Public Class TestHost
             timer.Start()
             Action()
         End Using
-        Assert.Empty(mSteps)
+        Assert.True(mSteps.Count = 0, "Steps left; messages: " & String.Join("|", Callback.Messages))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -131,6 +131,11 @@ Public Module Ui
         Dim t As TreeView = Tree(Form)
         t.SelectedNode = t.Nodes.Find(FieldPath, True)(0)
         Click(Form, "cmdLisa")
+    End Sub
+
+    ''' <summary>Raises a control's event as the user's key or mouse would, e.g. "OnKeyDown".</summary>
+    Public Sub Raise(ByVal Target As Control, ByVal Method As String, ByVal Args As EventArgs)
+        Target.GetType().GetMethod(Method, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Target, {Args})
     End Sub
 
     Public Function ListNames(ByVal Form As Control) As String()

@@ -6,6 +6,18 @@ Namespace Mellaria.SAF.SAFCompNET
 
     Public Class SAFIForm
         Inherits Form
+
+        ''' <summary>
+        ''' Centers the form during Load, as WinForms on Windows does, so that a position a form sets
+        ''' after its base Load stands; Mono would center it again once it is shown.
+        ''' </summary>
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            If StartPosition = FormStartPosition.CenterScreen Then
+                StartPosition = FormStartPosition.Manual
+                CenterToScreen()
+            End If
+            MyBase.OnLoad(e)
+        End Sub
     End Class
 
     Public Class SAFIButton
