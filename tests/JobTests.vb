@@ -57,8 +57,7 @@ Public Class JobTests
             Dim file As String = host.FilePath("companies.xlsx")
             host.OnForm("frmWizard", Sub(w)
                                          AddField(w, "Code")
-                                         w.Controls.Find("ctlExcel1", True)(0).GetType()
-                                         CType(w.Controls.Find("ctlExcel1", True)(0), ctlExcel).AddToList("Created", "Since", "", "yyyy")
+                                         CType(w, frmWizard).ctlExcel1.AddToList("Created", "Since", "", "yyyy")
                                          Find(Of CheckBox)(w, "chkFilter").Checked = True
                                          CType(w, frmWizard).Filter = "ID<3"
                                          Find(Of CheckBox)(w, "chkOpenFile").Checked = False

@@ -420,8 +420,12 @@ Namespace SAFHost
             End Get
         End Property
 
-        ''' <summary>Qualifies the names in an expression; quoted text, numbers and functions stay.</summary>
+        ''' <summary>
+        ''' Qualifies the names in an expression; quoted text, numbers and functions stay, and ODBC
+        ''' escapes such as {d '2020-01-01'} and {fn UCASE(Name)} lose their braces.
+        ''' </summary>
         Public Function Resolve(ByVal Expression As String) As String
+            Expression = RegularExpressions.Regex.Replace(Expression, "\{(?:fn|ts|d|t)\s+([^{}]*)\}", "$1", RegularExpressions.RegexOptions.IgnoreCase)
             Dim result As New StringBuilder()
             Dim i As Integer = 0
             Do While i < Expression.Length
