@@ -32,8 +32,7 @@ Public Class JobTests
                                          AddField(w, "Code")
                                          AddField(w, "CreditLimit")
                                          AddField(w, "Created")
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.Export("ExcelExport", "GRCompany", file, New Integer() {1, 3})
             Using p As New ExcelPackage(New FileInfo(file))
@@ -60,8 +59,7 @@ Public Class JobTests
                                          CType(w, frmWizard).ctlExcel1.AddToList("Created", "Since", "", "yyyy")
                                          Find(Of CheckBox)(w, "chkFilter").Checked = True
                                          CType(w, frmWizard).Filter = "ID<3"
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.Export("ExcelExport", "GRCompany", file)
             Dim names As String() = Nothing, tags As String() = Nothing, filter As String = Nothing
@@ -94,8 +92,7 @@ Public Class JobTests
                                          AddField(w, "Name")
                                          AddField(w, "CreditLimit")
                                          Find(Of CheckBox)(w, "chkCreateHeaderLine").Checked = True
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.Export("TextExport", "GRCompany", file, New Integer() {1, 2})
             Assert.Equal({"Code;Name;CreditLimit", """ACME"";""Acme """"Tools"""" Ltd"";15000.50", """BALT"";""Baltic Trade"";2500.00"}, IO.File.ReadAllLines(file))
@@ -160,8 +157,7 @@ Public Class JobTests
                                                  Find(Of ListView)(w, "lvwList").Items(1).Selected = True
                                                  Click(w, "cmdEdit")
                                              End If
-                                             Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                             Click(w, "cmdExport")
+                                             ExportNow(w)
                                          End Sub)
                 host.Export("ExcelExport", "SDINVOICE", host.FilePath(sum & ".xlsx"))
             Next
@@ -184,8 +180,7 @@ Public Class JobTests
                                          AddField(w, "Code")
                                          Raise(Find(Of CheckBox)(w, "chkFilter"), "OnClick", EventArgs.Empty)
                                          Click(w, "cmdFilter")
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.OnForm("frmFilter", Sub(f)
                                          Find(Of TextBox)(f, "txtFilter").Text = "Code ==="
@@ -264,8 +259,7 @@ Public Class JobTests
                                              start = String.Join(",", ListTags(w))
                                              Tree(w).Nodes.Find("BQListRow", False)(0).Expand()
                                              AddField(w, "BQListRow.Argument")
-                                             Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                             Click(w, "cmdExport")
+                                             ExportNow(w)
                                          End Sub)
                 host.Export(exporter, "BPBooking", host.FilePath(If(exporter = "TextExport", "r.txt", "r.xlsx")))
             Next
@@ -306,8 +300,7 @@ Public Class JobTests
                                          seen.Add(Find(Of Button)(w, "cmdExport").Text & "|" & Find(Of CheckBox)(w, "chkFilter").Text)
                                          AddField(w, "Code")
                                          Click(w, "cmdTemplate")
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.OnForm("frmTemplate", Sub(f)
                                            seen.Add(Find(Of Button)(f, "cmdSave").Text & "|" & f.Text)

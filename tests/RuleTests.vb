@@ -66,8 +66,7 @@ Public Class RuleTests
                                          Tree(w).Nodes.Find("SDINVOICEROW", False)(0).Expand()
                                          AddField(w, "SDINVOICEROW.Amount")
                                          Find(Of CheckBox)(w, "chkHeaderRows").Checked = True
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.Export("ExcelExport", "SDINVOICE", host.FilePath("o.xlsx"), Order:="DocNo desc")
             Using p As New ExcelPackage(New FileInfo(host.FilePath("o.xlsx")))
@@ -84,8 +83,7 @@ Public Class RuleTests
             host.OnForm("frmWizard", Sub(w)
                                          AddField(w, "Code")
                                          Find(Of CheckBox)(w, "chkCreateHeaderLineV").Checked = True
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.Export("TextExport", "GRCompany", host.FilePath("o.txt"), Order:="Code desc")
             Assert.Equal({"Code", """NORD""", """BALT""", """ACME"""}, File.ReadAllLines(host.FilePath("o.txt")))
@@ -111,8 +109,7 @@ Public Class RuleTests
                                          AddField(w, "Code")
                                          Find(Of CheckBox)(w, "chkFilter").Checked = True
                                          CType(w, frmWizard).Filter = "Code ==="
-                                         Find(Of CheckBox)(w, "chkOpenFile").Checked = False
-                                         Click(w, "cmdExport")
+                                         ExportNow(w)
                                      End Sub)
             host.Export("ExcelExport", "GRCompany", file)
             Dim count As Integer = -1

@@ -126,6 +126,12 @@ Public Module Ui
         Return Find(Of TreeView)(Form, "treeStruc")
     End Function
 
+    ''' <summary>Unticks "Show Excel table" (or "Open text file") and presses Export.</summary>
+    Public Sub ExportNow(ByVal Form As Control)
+        Find(Of CheckBox)(Form, "chkOpenFile").Checked = False
+        Click(Form, "cmdExport")
+    End Sub
+
     ''' <summary>Selects the tree node of a field path and presses Add.</summary>
     Public Sub AddField(ByVal Form As Control, ByVal FieldPath As String)
         Dim t As TreeView = Tree(Form)

@@ -120,10 +120,6 @@ Namespace SAFHost
             Next
             Return result
         End Function
-
-        Friend Function TypeExists(ByVal SAFType As String) As Boolean
-            Return Query("select name from sqlite_master where type = 'table' and name = @p0 collate nocase", Nothing, SAFType).Count > 0
-        End Function
     End Class
 
     Public Class SQLiteConnect
@@ -201,7 +197,6 @@ Namespace SAFHost
         ''' <summary>The records of SAFType; LinkField is the field of the rows that links them to their record.</summary>
         Public Sub New(ByVal Server As SQLiteServer, ByVal SAFType As String, ByVal Order As String, ByVal Filter As String, ByVal LinkField As String)
             mServer = Server
-            If Not Server.TypeExists(SAFType) Then Throw New ArgumentException("Unknown type: " & SAFType)
             mType = SAFType
             mOrder = If(Order, "")
             mFilter = If(Filter, "")
