@@ -1,7 +1,6 @@
 ' Stand-in for the SAF host's data server (ISAFServer, ISAFConnect, ISAFObject) over a SQLite
 ' database: a type is a table, its fields are the table's columns, and the data dictionary table
 ' SAFDICT(SAFTYPE, FIELD, LINKATTR) gives the link fields, each named after the type it reaches.
-Imports System.Globalization
 Imports System.Text
 Imports Mono.Data.Sqlite
 Imports Mellaria.SAF.SAFTypeLibNET
@@ -13,7 +12,7 @@ Namespace SAFHost
         Implements ISAFServer
 
         Private ReadOnly mDb As SqliteConnection
-        Private mConnect As SQLiteConnect
+        Private ReadOnly mConnect As SQLiteConnect
 
         Public Sub New(ByVal DatabaseFile As String, ByVal UserName As String, ByVal UserID As Integer)
             mDb = New SqliteConnection("Data Source=" & DatabaseFile)
