@@ -260,7 +260,6 @@ Namespace SAFHost
 
         Public Property Field(ByVal Name As String) As Object Implements ISAFObject.Field
             Get
-                If Not mFields.Exists(Name) Then Throw New ArgumentException("Unknown field: " & Name)
                 Dim f As ISAFField = mFields(Name)
                 Dim row As Dictionary(Of String, Object) = Current
                 Select Case f.LinkAttributes
