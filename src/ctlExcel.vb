@@ -687,10 +687,10 @@ DelErr:
         End If
     End Sub
     Public Function GetListColumnsSize(ByVal index As Integer) As Integer
-        GetListColumnsSize = lvwList.Columns(index).Width
+        GetListColumnsSize = lvwList.Columns(index - 1).Width
     End Function
     Public Sub SetListColumnSize(ByVal index As Integer, ByVal Width As Integer)
-        lvwList.Columns(index).Width = Width
+        lvwList.Columns(index - 1).Width = Width
     End Sub
 
 

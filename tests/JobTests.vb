@@ -279,12 +279,12 @@ Public Class JobTests
             Dim seen As String = Nothing
             host.OnForm("frmWizard", Sub(w)
                                          w.SetBounds(40, 30, 700, 520)
-                                         Find(Of ListView)(w, "lvwList").Columns(1).Width = 150
+                                         Find(Of ListView)(w, "lvwList").Columns(0).Width = 150
                                          Click(w, "cmdCancel")
                                      End Sub)
             host.Export("TextExport", "GRCompany", host.FilePath("p.txt"))
             host.OnForm("frmWizard", Sub(w)
-                                         seen = String.Join(",", w.Left, w.Top, w.Width, w.Height, Find(Of ListView)(w, "lvwList").Columns(1).Width)
+                                         seen = String.Join(",", w.Left, w.Top, w.Width, w.Height, Find(Of ListView)(w, "lvwList").Columns(0).Width)
                                          Click(w, "cmdCancel")
                                      End Sub)
             host.Export("ExcelExport", "GRCompany", host.FilePath("p.xlsx"))
