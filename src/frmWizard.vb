@@ -205,6 +205,11 @@ On Error Resume Next
 	Public Sub Initialize()
 On Error Resume Next
 		
+		' Both header-line checkboxes are placed on the row of chkHeaderRows at run time, so their
+		' designer locations have no effect.
+		chkCreateHeaderLine.Location = New System.Drawing.Point(chkHeaderRows.Left, chkHeaderRows.Top)
+		chkCreateHeaderLineV.Location = New System.Drawing.Point(chkFilter.Left, chkHeaderRows.Top)
+		
 		' Position and size are stored in twips. When a key is missing, the current value is the
 		' default, so the form stays put. For example, at 96 DPI a Left of 100 pixels is stored as
 		' 1500.
@@ -221,11 +226,6 @@ On Error Resume Next
 		If CInt(Settings.SettingsValue("ExcelExpCol2Width", 0)) <> 0 Then
 			ctlExcel1.SetListColumnSize(2, CInt(Settings.SettingsValue("ExcelExpCol2Width")))
 		End If
-		
-		' Both header-line checkboxes are placed on the row of chkHeaderRows at run time, so their
-		' designer locations have no effect.
-		chkCreateHeaderLine.Location = New System.Drawing.Point(chkHeaderRows.Left, chkHeaderRows.Top)
-		chkCreateHeaderLineV.Location = New System.Drawing.Point(chkFilter.Left, chkHeaderRows.Top)
 		
 	End Sub
 

@@ -278,17 +278,18 @@ Public Class JobTests
         Using host As New TestHost()
             Dim seen As String = Nothing
             host.OnForm("frmWizard", Sub(w)
-                                         w.SetBounds(40, 30, 700, 520)
+                                         w.SetBounds(40, 30, 808, 587)
                                          Find(Of ListView)(w, "lvwList").Columns(0).Width = 150
                                          Click(w, "cmdCancel")
                                      End Sub)
-            host.Export("TextExport", "GRCompany", host.FilePath("p.txt"))
+            host.Export("ExcelExport", "GRCompany", host.FilePath("p.xlsx"))
             host.OnForm("frmWizard", Sub(w)
-                                         seen = String.Join(",", w.Left, w.Top, w.Width, w.Height, Find(Of ListView)(w, "lvwList").Columns(0).Width)
+                                         seen = String.Join(",", w.Left, w.Top, w.Width, w.Height, Find(Of ListView)(w, "lvwList").Columns(0).Width,
+                                                            Find(Of CheckBox)(w, "chkCreateHeaderLine").Top >= Find(Of Control)(w, "ctlExcel1").Bottom)
                                          Click(w, "cmdCancel")
                                      End Sub)
-            host.Export("ExcelExport", "GRCompany", host.FilePath("p.xlsx"))
-            Assert.Equal("40,30,700,520,150", seen)
+            host.Export("TextExport", "GRCompany", host.FilePath("p.txt"))
+            Assert.Equal("40,30,808,587,150,True", seen)
         End Using
     End Sub
 
