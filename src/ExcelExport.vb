@@ -308,7 +308,7 @@ Exit_Loop:
                 ExcelSheet = True
                 Continue Do
 next_line:
-                If CType(xlSheet.Cells(1, r).Value, String) <> "" Then GoTo Nextr
+                If CType(xlSheet.Cells(1, r).Value, String) <> "" AndAlso InStr(1, GetExcelComment(1, r), "Filter=", vbTextCompare) = 0 Then GoTo Nextr
                 On Error Resume Next
                 If Not xlSheet.Cells(1, r).Comment Is Nothing Then
                     F5 = GetExcelComment(1, r)
@@ -377,6 +377,7 @@ next_line:
                         If Err.Number <> 0 Then
                             FilterCanceled = True
                             RowObject.Filter = sTemp
+                            mCallback.MsgBox(1, SStr(safStrings.msg_InvalidFilter), SAFMsgBoxStyle.vbExclamation, "", "", 0)
                         End If
                         On Error GoTo Error_
                     End If
@@ -432,18 +433,16 @@ next_line:
                     mCallback.MsgBox(1, SStr(safStrings.msg_ColOverflow), SAFMsgBoxStyle.msMsgCritical, "", "", 0)
                     GoTo Exit_
                 End If
-                If Not mRObjectType = "" Then
-                    For i = 0 To uc.Count - 1
-                        If Not isRowObject Then
-                            If InStr(uc.ListItem(i, 1), mRObjectType, vbTextCompare) > 0 Then isRowObject = True
+                For i = 0 To uc.Count - 1
+                    If Not isRowObject And Not mRObjectType = "" Then
+                        If InStr(uc.ListItem(i, 1), mRObjectType, vbTextCompare) > 0 Then isRowObject = True
+                    End If
+                    If Not bSum Then
+                        If InStr(1, uc.ListItem(i, 1), "sum(", vbTextCompare) > 0 Then
+                            bSum = True
                         End If
-                        If Not bSum Then
-                            If InStr(1, uc.ListItem(i, 1), "sum(", vbTextCompare) > 0 Then
-                                bSum = True
-                            End If
-                        End If
-                    Next
-                End If
+                    End If
+                Next
                 If Not isRowObject Then RObjectOrder = ""
                 If bSum Then
                     RootOrder = ""
@@ -589,7 +588,7 @@ next_line:
                 tmpFields = "ID,," & tmpFields
                 HeaderRows = nFields + 2
                 If RowObject.Filter <> "" AndAlso tmpFilter <> "" AndAlso Not RowObject.Filter = tmpFilter Then
-                    tmpFields = "Filter(" & tmpFields & ";" & tmpFilter & " AND " & RowObject.Filter & ")"
+                    tmpFields = "Filter(" & tmpFields & ";(" & tmpFilter & ") AND (" & RowObject.Filter & "))"
                 ElseIf RowObject.Filter <> "" Then
                     tmpFields = "Filter(" & tmpFields & ";" & RowObject.Filter & ")"
                 ElseIf tmpFilter <> "" Then
@@ -826,6 +825,7 @@ Save_:
         xlSheet.View.TabSelected = True
         xlSheet.Cells(xlSheet.Dimension.Address).AutoFitColumns()
 
+        On Error GoTo Error_
         xlApp.SaveAs(New FileInfo(me_FileName))
         If Not bAccessDenied Then
             mCallback.MsgBox(1, SStr(safStrings.msg_ExSuccess), SAFMsgBoxStyle.msMsgInformation, "", "", 0)
@@ -852,6 +852,7 @@ Exit_:
         RObject = Nothing
         uc = Nothing
         ob = Nothing
+        fFilter.Dispose()
         Exit Function
 Error_:
         ErrLine = Erl()

@@ -316,11 +316,12 @@ Public RObject As ISAFObject
                     sRowType = RowObject.Filter
                     On Error Resume Next
                     ' A filter that raises an error is undone, the previous filter is restored,
-                    ' and FilterFailed is set.
+                    ' FilterFailed is set and the user is told.
                     RowObject.Filter = wFrm.Filter
                     If Err.Number <> 0 Then
                         FilterFailed = True
                         RowObject.Filter = sRowType
+                        mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.msg_InvalidFilter), SAFMsgBoxStyle.vbExclamation, "", "", 0)
                     End If
                     On Error GoTo Err_handler
                 End If
@@ -351,22 +352,20 @@ Public RObject As ISAFObject
                 'Mitu rida eksportida (arv v1xxtatud read)
                 PrintCount = 1
                 'Vaatab kas reportobjekti sfield sisaldub exportis'
-                If Not RObject Is Nothing Then
-                    For i1 = 0 To uc.Count - 1
-                        If Not isRObjectField Then
-                            ' InStr uses Option Compare Text here, so the type name and "sum("
-                            ' match regardless of case.
-                            If InStr(uc.ListItem(i1, 1), mRObjectType) > 0 Then
-                                isRObjectField = True
-                            End If
+                For i1 = 0 To uc.Count - 1
+                    If Not isRObjectField And Not RObject Is Nothing Then
+                        ' InStr uses Option Compare Text here, so the type name and "sum("
+                        ' match regardless of case.
+                        If InStr(uc.ListItem(i1, 1), mRObjectType) > 0 Then
+                            isRObjectField = True
                         End If
-                        If Not isRowSum Then
-                            If InStr(1, uc.ListItem(i1, 1), "sum(") > 0 Then
-                                isRowSum = True
-                            End If
+                    End If
+                    If Not isRowSum Then
+                        If InStr(1, uc.ListItem(i1, 1), "sum(") > 0 Then
+                            isRowSum = True
                         End If
-                    Next
-                End If
+                    End If
+                Next
 
                 ' Without a selected report object column, the report object's order is dropped
                 ' from the sort.
@@ -555,7 +554,7 @@ Public RObject As ISAFObject
                     ' The report filter and the wizard filter are joined with AND only when both
                     ' are set and differ. When they are equal, the next branch uses the row filter
                     ' alone.
-                    ExportLine = "Filter(" & ExportLine & ";" & tmpFilter & " AND " & RowObject.Filter & ")"
+                    ExportLine = "Filter(" & ExportLine & ";(" & tmpFilter & ") AND (" & RowObject.Filter & "))"
                 ElseIf RowObject.Filter <> "" Then
                     ExportLine = "Filter(" & ExportLine & ";" & RowObject.Filter & ")"
                 ElseIf tmpFilter <> "" Then

@@ -106,7 +106,7 @@ ErrHandle:
 
         If Not IsNothing(Selection) Then
             If IsReference(Selection) Or IsArray(Selection) Then
-                For Each e In (CType(Selection, Object()))
+                For Each e In (CType(Selection, Array))
                     tmp = tmp & "," & CStr(e)
                 Next e
                 ' With an empty array, the result stays an empty string.

@@ -47,6 +47,12 @@ Public Class JobTests
                 Assert.Null(ws.Cells(4, 1).Value)
             End Using
             Assert.Equal("False", host.Server.SAFConnect.GetUserOption(1, "ExcelExport", "ShowTable", Nothing, False))
+            host.OnForm("frmWizard", Sub(w)
+                                         AddField(w, "Code")
+                                         ExportNow(w)
+                                     End Sub)
+            host.Export("ExcelExport", "GRCompany", host.FilePath("missing/companies.xlsx"))
+            Assert.Contains("Error saving file", host.Callback.Messages.Last())
         End Using
     End Sub
 
@@ -62,6 +68,10 @@ Public Class JobTests
                                          ExportNow(w)
                                      End Sub)
             host.Export("ExcelExport", "GRCompany", file)
+            Using p As New ExcelPackage(New FileInfo(file))
+                p.Workbook.Worksheets("Sheet1").Cells(1, 3).Value = "Note"
+                p.Save()
+            End Using
             Dim names As String() = Nothing, tags As String() = Nothing, filter As String = Nothing
             host.OnForm("frmWizard", Sub(w)
                                          names = ListNames(w)
@@ -197,6 +207,24 @@ Public Class JobTests
                 Assert.Equal({"NORD", ""}, {ws.Cells(2, 1).Text, ws.Cells(3, 1).Text})
                 Assert.Equal("Filter=Code LIKE 'N%'", ws.Cells(1, 2).Comment.Text)
             End Using
+            host.Callback.Messages.Clear()
+            Dim either As String = "Code='ACME' OR Code='NORD'"
+            For Each export As String() In {({"ExcelExport", either, "o.xlsx"}), ({"TextExport", either, "o.txt"}), ({"TextExport", "Code ===", "r.txt"})}
+                Dim filter As String = export(1)
+                host.OnForm("frmWizard", Sub(w)
+                                             AddField(w, "Code")
+                                             Find(Of CheckBox)(w, "chkFilter").Checked = True
+                                             CType(w, frmWizard).Filter = filter
+                                             ExportNow(w)
+                                         End Sub)
+                host.Export(export(0), "GRCompany", host.FilePath(export(2)), New Integer() {1, 2})
+            Next
+            Using p As New ExcelPackage(New FileInfo(host.FilePath("o.xlsx")))
+                Assert.Equal({"ACME", ""}, {p.Workbook.Worksheets(1).Cells(2, 1).Text, p.Workbook.Worksheets(1).Cells(3, 1).Text})
+            End Using
+            Assert.Equal({"""ACME"""}, IO.File.ReadAllLines(host.FilePath("o.txt")))
+            Assert.Equal({"""ACME""", """BALT"""}, IO.File.ReadAllLines(host.FilePath("r.txt")))
+            Assert.Contains("Invalid filter.", host.Callback.Messages)
         End Using
     End Sub
 

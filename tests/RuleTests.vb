@@ -38,8 +38,9 @@ Public Class RuleTests
                 seen.Add(tmpFilter)
             Next
             me_Selection = Nothing
+            seen.Add(MakeFilter(New Integer() {3, 7}))
             Assert.Equal({"ID IN (3,7)", "ID=5", "Code='X'", "ID<3", "ID<3 And Code<>'X'", "ID IN (1,2)", "1=0",
-                          "ID=2 and WDOCUMENT.DOCNAME='PAYROLL'", "ID=2"}, seen)
+                          "ID=2 and WDOCUMENT.DOCNAME='PAYROLL'", "ID=2", "ID IN (3,7)"}, seen)
         End Using
     End Sub
 
@@ -112,6 +113,7 @@ Public Class RuleTests
                                          ExportNow(w)
                                      End Sub)
             host.Export("ExcelExport", "GRCompany", file)
+            Assert.Contains("Invalid filter.", host.Callback.Messages)
             Dim count As Integer = -1
             host.OnForm("frmWizard", Sub(w)
                                          count = CType(w, frmWizard).ctlExcel1.Count

@@ -10,13 +10,17 @@ Imports SAFHost
 
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>The host's answers: message boxes from a queue (OK where it is empty), the input box from Edit.</summary>
+''' <summary>
+''' The host's answers: message boxes from a queue (OK where it is empty), the input box from Edit;
+''' the progress stops the export after 10000 notices, so a run that never ends fails instead.
+''' </summary>
 Public Class TestCallback
     Implements ISAFCallback
 
     Public ReadOnly Messages As New List(Of String)
     Public ReadOnly Answers As New Queue(Of Integer)
     Public Edit As Action(Of ISAFParams)
+    Private mNotices As Integer
 
     Public Function MsgBox(ByVal Level As Integer, ByVal Prompt As String, ByVal Style As SAFMsgBoxStyle, ByVal Title As String, ByVal HelpFile As String, ByVal Context As Integer) As SAFMsgBoxResult Implements ISAFCallback.MsgBox
         Messages.Add(Prompt)
@@ -24,7 +28,8 @@ Public Class TestCallback
     End Function
 
     Public Function Notify(ByVal Level As Integer, ByVal Kind As enuSAFNotifies, ByVal Text As String, ByVal Value As Object) As Boolean Implements ISAFCallback.Notify
-        Return True
+        mNotices += 1
+        Return mNotices < 10000
     End Function
 
     Public Function InputBox(ByVal Level As Integer, ByVal Params As ISAFParams, ByVal Style As SAFMsgBoxStyle, ByVal Title As String) As Boolean Implements ISAFCallback.InputBox
