@@ -258,9 +258,9 @@ CreateError:
         Dim depth As Integer
         Dim tmpNode As TreeNode
         Dim SortedKeys As SortedList(Of String, String)
-        ' mFlags is replaced here and in the branches below, not merged. After the first call only
-        ' link bits remain, so efpShowID, efpFolders and the empty-node flags read later in this
-        ' control are cleared.
+        ' mFlags is replaced here and in the branches below; the caller's other flags (efpShowID,
+        ' efpFolders and the empty-node flags) are kept aside and put back after them.
+        Dim callerFlags As enuFPickerFlags = mFlags And Not efpLinkMask
         If mSAFType = "WRPERSON" Or mSAFType = "ERPerson" Or mSAFType = "GRARTCOMPLETION" Then
             mFlags = enuFPickerFlags.efpLinkN1 Or enuFPickerFlags.efpLink11
         Else
@@ -335,6 +335,7 @@ CreateError:
                 End If
             End If
         End If
+        mFlags = mFlags Or callerFlags
         For Each f In fields
             KeyField = f.Name
             tmpDesc = Translate(KeyField, , SAFLang)
@@ -768,6 +769,7 @@ DelErr:
     End Sub
     Public Sub ClearList()
         ReDim mList(100)
+        mListIndex = -1
         lvwList.Items.Clear()
     End Sub
 

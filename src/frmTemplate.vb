@@ -153,6 +153,7 @@ aSafExit:
         End If
 
         mOut = New System.IO.StreamWriter(mFile, False)
+        If mOut Is Nothing Then GoTo aSafExit
 
         If tOB.Find("NAME='" & Replace(mTmpl, "'", "''") & "'", SAFFindDirectionEnum.SAFFindForward) Then
 
@@ -229,7 +230,7 @@ aSafExit:
             GoTo aSafExit
         End If
 
-        If CInt(mDVItem.SubItems.Item("Count").Value) > 0 Then
+        If CInt(mDVItem.SubItems.Item("Count")?.Value) > 0 Then
 
             mDVItem = Nothing
             mDVItem = mDVItems.Item("General")
@@ -239,7 +240,7 @@ aSafExit:
                 GoTo aSafExit
             End If
             ' Option Compare Text makes the table match case-insensitive.
-            If CStr(mDVItem.SubItems.Item("Table").Value) = mTable Then
+            If CStr(mDVItem.SubItems.Item("Table")?.Value) = mTable Then
 
                 mParams = mServer.newISAFParams()
                 ' The file name is only offered as a default; the user may rename it in the input
@@ -363,7 +364,7 @@ aSafExit:
 	
 	Private Sub cmdSave_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSave.Click
 		
-        On Error Resume Next
+        On Error GoTo aSafExit
 		Dim mbResult As SAFMsgBoxResult
 
 		Dim mVal As String

@@ -12,8 +12,8 @@ Imports Mellaria.SAF.VB6Helper
 Friend Class frmWizard
 	Inherits SAFIForm
 	''' <summary>
-	''' Set True by Cancel and by Export when the field list is empty. Set False only by a
-	''' successful Export.
+	''' Set True each time the dialog is shown, by Cancel and by Export when the field list is
+	''' empty. Set False only by a successful Export, so the close box cancels too.
 	''' </summary>
 	Public Canceled As Boolean
 	
@@ -39,6 +39,11 @@ Friend Class frmWizard
         Initialize()
 	End Sub
 
+	Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+		If Visible Then Canceled = True
+		MyBase.OnVisibleChanged(e)
+	End Sub
+
     ''' <summary>
     ''' The two header-line options exclude each other, but both may be left unchecked.
     ''' </summary>
@@ -55,8 +60,8 @@ Friend Class frmWizard
 	End Sub
 	
 	Private Sub chkFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkFilter.Click
-		' The filter can only be edited while the checkbox is ticked. Load starts with the button
-		' disabled.
+		' The filter can only be edited while the checkbox is ticked. Load sets the button the same
+		' way.
 		cmdFilter.Enabled = chkFilter.Checked
 	End Sub
 	
@@ -72,6 +77,7 @@ Friend Class frmWizard
 				' untouched.
 				mFilter = .txtFilter.Text
 			End If
+			.Dispose()
 		End With
 		fFilter = Nothing
 	End Sub
@@ -195,10 +201,10 @@ On Error Resume Next
 			End If
 			.cmdTemplate.Text = SStr(safStrings.str_cmdTemplates)
 			.chkHeaderRows.Text = SStr(safStrings.str_chkHeaderRows)
-			.cmdFilter.Enabled = False
+			.cmdFilter.Enabled = .chkFilter.Checked
 		End With
 		
-		mQMarks = """"
+		If mQMarks = "" Then mQMarks = """"
 		
 	End Sub
 	
@@ -352,8 +358,8 @@ nxt:
 	End Sub
 	
 	''' <summary>
-	''' Returns False only when templates exist for this type but none has this Name. It returns
-	''' True, with nothing changed, when the category has no rows.
+	''' Returns False when templates exist for this type but none has this Name, or when they
+	''' cannot be read. It returns True, with nothing changed, when the category has no rows.
 	''' </summary>
 	Public Function LoadTemplate(ByRef Name As String) As Boolean
 On Error Resume Next
@@ -367,6 +373,7 @@ On Error Resume Next
 		objConnect = SAFObject.SAFConnect.Parent
 		
 		rs = objConnect.InitObject("SAFMOPTION", "", "CATEGORY='ExpTmpl." & SAFObject.SAFType & "'", "", SAFRecordSetType.SAFCliRecordSet)
+		If rs Is Nothing Then GoTo nxt
 		
 		If Not rs.EOF Then
 			

@@ -150,6 +150,21 @@ Public Class JobTests
             host.Export("ExcelExport", "SDINVOICE", host.FilePath("x.xlsx"))
             Assert.Equal({"FolderNotExp:FolderNotExp", "GRCompany.Code,GRCompany.Created,GRCompany.CreditLimit,GRCompany.Name,GRCompany.GRCompanyCat", "DocDate,DocNo,GRCompany.Name", "DocNo,GRCompany.Name|upper(GRCompany.Name)", "True"}, seen)
             Assert.False(IO.File.Exists(host.FilePath("x.xlsx")))
+            host.OnForm("frmWizard", Sub(w)
+                                         AddField(w, "DocNo")
+                                         host.Callback.Edit = Sub(p) p.Value("Value") = "nosuch(DocNo)"
+                                         Find(Of ListView)(w, "lvwList").Items(0).Selected = True
+                                         Click(w, "cmdEdit")
+                                         ExportNow(w)
+                                     End Sub)
+            host.OnForm("frmWizard", Sub(w)
+                                         host.Callback.Edit = Sub(p) p.Value("Value") = "DocNo"
+                                         Find(Of ListView)(w, "lvwList").Items(0).Selected = True
+                                         Click(w, "cmdEdit")
+                                         w.Close()
+                                     End Sub)
+            host.Export("ExcelExport", "SDINVOICE", host.FilePath("x.xlsx"))
+            Assert.False(IO.File.Exists(host.FilePath("x.xlsx")))
         End Using
     End Sub
 

@@ -148,12 +148,14 @@ Public Class RuleTests
             host.OnForm("frmTemplate", Sub(f)
                                            Find(Of ComboBox)(f, "cmbTemplate").SelectedIndex = 1
                                            Click(f, "cmdExport")
+                                           Click(f, "cmdExport")
                                            host.Callback.Edit = Sub(p) p.Value("Name") = "Imported"
                                            Click(f, "cmdImport")
                                            Click(f, "cmdImport")
                                            items = String.Join(",", Find(Of ComboBox)(f, "cmbTemplate").Items.Cast(Of Object)())
                                            Click(f, "cmdCancel")
                                        End Sub)
+            host.OnForm("", Sub(d) ChooseFile(d, host.FilePath("missing/list.ini")))
             host.OnForm("", Sub(d) ChooseFile(d, ini))
             host.OnForm("", Sub(d) ChooseFile(d, ini))
             host.OnForm("", Sub(d) ChooseFile(d, other))
