@@ -301,14 +301,15 @@ Nextr:
                         End If
                     End If
                 Else
-                    GoTo next_line
+                    GoTo read_filter
                 End If
 Exit_Loop:
                 TerminateExcel()
                 ExcelSheet = True
                 Continue Do
 next_line:
-                If CType(xlSheet.Cells(1, r).Value, String) <> "" AndAlso InStr(1, GetExcelComment(1, r), "Filter=", vbTextCompare) = 0 Then GoTo Nextr
+                If CType(xlSheet.Cells(1, r).Value, String) <> "" Then GoTo Nextr
+read_filter:
                 On Error Resume Next
                 If Not xlSheet.Cells(1, r).Comment Is Nothing Then
                     F5 = GetExcelComment(1, r)
