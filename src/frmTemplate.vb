@@ -92,19 +92,19 @@ Friend Class frmTemplate
 			' deleted. Option Compare Text makes this test case-insensitive.
 			If VB.Left(tOB.Field("SAFINDEX"), 3) = "SAF" Then
 				
-				mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplDelete), 16 + 16 + 16, "", "", 0)
+				mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplDelete), SAFMsgBoxStyle.vbExclamation, "", "", 0)
 				
 			Else
 				
-				mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_DeleteQuestion), 16 + 16 + 4, "", "", 0)
-				' A result of 7 (No) leaves the record untouched; the list is still refreshed at
+				mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_DeleteQuestion), SAFMsgBoxStyle.vbYesNo + SAFMsgBoxStyle.vbQuestion, "", "", 0)
+				' A No leaves the record untouched; the list is still refreshed at
 				' aSafExit.
-				If mbResult = 7 Then GoTo aSafExit
+				If mbResult = SAFMsgBoxResult.vbNo Then GoTo aSafExit
 				tOB.Delete()
 				
 			End If
 		Else
-			mCallback.MsgBox(1, SStr(safStrings.msg_DoesntExist), 16 + 16 + 16, "", "", 0)
+			mCallback.MsgBox(1, SStr(safStrings.msg_DoesntExist), SAFMsgBoxStyle.vbExclamation, "", "", 0)
 		End If
 aSafExit: 
 		
@@ -147,8 +147,8 @@ aSafExit:
         On Error Resume Next
         If System.IO.File.Exists(mFile) Then
 
-            mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_OverwriteFile), 16 + 16 + 4, "", "", 0)
-            If mbResult = 7 Then GoTo aSafExit
+            mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_OverwriteFile), SAFMsgBoxStyle.vbYesNo + SAFMsgBoxStyle.vbQuestion, "", "", 0)
+            If mbResult = SAFMsgBoxResult.vbNo Then GoTo aSafExit
 
         End If
 
@@ -163,7 +163,7 @@ aSafExit:
 
             ' This keeps only the folder, so "C:\t\Monthly.ini" stores "C:\t" for the next export.
             Settings.SettingsValue("ExpTmplInitDir", Nothing) = VB.Left(mFD.FileName, InStrRev(mFD.FileName, "\", , CompareMethod.Text) - 1)
-            mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplExported), 16 + 16 + 32, "", "", 0)
+            mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplExported), SAFMsgBoxStyle.vbInformation, "", "", 0)
 
         End If
 
@@ -226,7 +226,7 @@ aSafExit:
         mDVItem = mDVItems.Item("Fields")
 
         If mDVItem Is Nothing Then
-            mCallback.MsgBox(1, SStr(safStrings.msg_InvalidTemplate), 16 + 16 + 16, "", "", 0)
+            mCallback.MsgBox(1, SStr(safStrings.msg_InvalidTemplate), SAFMsgBoxStyle.vbExclamation, "", "", 0)
             GoTo aSafExit
         End If
 
@@ -236,7 +236,7 @@ aSafExit:
             mDVItem = mDVItems.Item("General")
 
             If mDVItem Is Nothing Then
-                mCallback.MsgBox(1, SStr(safStrings.msg_InvalidTemplate), 16 + 16 + 16, "", "", 0)
+                mCallback.MsgBox(1, SStr(safStrings.msg_InvalidTemplate), SAFMsgBoxStyle.vbExclamation, "", "", 0)
                 GoTo aSafExit
             End If
             ' Option Compare Text makes the table match case-insensitive.
@@ -254,13 +254,13 @@ aSafExit:
                     If tOB.Find("Name='" & Replace(CStr(SAFServFunctions.ParamsValue(mParams, "Name")), "'", "''") & "'", SAFFindDirectionEnum.SAFFindForward) Then
                         If VB.Left(tOB.Field("SAFINDEX"), 3) = "SAF" Then
 
-                            mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplOverwrite), 16 + 16 + 16, "", "", 0)
+                            mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplOverwrite), SAFMsgBoxStyle.vbExclamation, "", "", 0)
                             GoTo aSafExit
 
                         Else
 
-                            mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_OverwriteTemplate), 16 + 16 + 4, "", "", 0)
-                            If mbResult = 7 Then GoTo aSafExit
+                            mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_OverwriteTemplate), SAFMsgBoxStyle.vbYesNo + SAFMsgBoxStyle.vbQuestion, "", "", 0)
+                            If mbResult = SAFMsgBoxResult.vbNo Then GoTo aSafExit
 
                             'SAVE
                             tOB.Field("Category") = "ExpTmpl." & mTable
@@ -296,14 +296,14 @@ aSafExit:
 
                 ' The file's table name is translated from English into the dialog language for
                 ' the message.
-                mCallback.MsgBox(1, SStr(safStrings.msg_WrongTable, mServer.Translate(mDVItem.SubItems.Item("Table").Value, SAFLanguageEnum.SAFENU, SAFLang)), 16 + 16 + 16, "", "", 0)
+                mCallback.MsgBox(1, SStr(safStrings.msg_WrongTable, mServer.Translate(mDVItem.SubItems.Item("Table").Value, SAFLanguageEnum.SAFENU, SAFLang)), SAFMsgBoxStyle.vbExclamation, "", "", 0)
                 GoTo aSafExit
 
             End If
 
         Else
 
-            mCallback.MsgBox(1, SStr(safStrings.msg_InvalidTemplate), 16 + 16 + 16, "", "", 0)
+            mCallback.MsgBox(1, SStr(safStrings.msg_InvalidTemplate), SAFMsgBoxStyle.vbExclamation, "", "", 0)
             GoTo aSafExit
 
         End If
@@ -346,7 +346,7 @@ aSafExit:
 				
 			Else
 				
-				mCallback.MsgBox(1, SStr(safStrings.msg_DoesntExist), 16 + 16 + 16, "", "", 0)
+				mCallback.MsgBox(1, SStr(safStrings.msg_DoesntExist), SAFMsgBoxStyle.vbExclamation, "", "", 0)
 				' Exit Sub keeps the dialog open and leaves Canceled unchanged.
 				Exit Sub
 				
@@ -377,13 +377,13 @@ aSafExit:
 		If tOB.Find("Name='" & Replace(mVal, "'", "''") & "'", SAFFindDirectionEnum.SAFFindForward) Then
 			If VB.Left(tOB.Field("SAFINDEX"), 3) = "SAF" Then
 				
-				mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplOverwrite), 16 + 16 + 16, "", "", 0)
+				mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplOverwrite), SAFMsgBoxStyle.vbExclamation, "", "", 0)
 				GoTo aSafExit
 				
 			Else
 				
-				mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_OverwriteTemplate), 16 + 16 + 4, "", "", 0)
-				If mbResult = 7 Then GoTo aSafExit
+				mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_OverwriteTemplate), SAFMsgBoxStyle.vbYesNo + SAFMsgBoxStyle.vbQuestion, "", "", 0)
+				If mbResult = SAFMsgBoxResult.vbNo Then GoTo aSafExit
 				
 			End If
 			tOB.Field("Category") = "ExpTmpl." & mTable
@@ -398,7 +398,7 @@ aSafExit:
 			tOB.Update()
 		End If
 		
-		mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplSaved), 16 + 16 + 32, "", "", 0)
+		mCallback.MsgBox(1, SStr(safStrings.msg_SAFTmplSaved), SAFMsgBoxStyle.vbInformation, "", "", 0)
 aSafExit: 
 		
 		RefreshCombo()
