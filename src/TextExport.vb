@@ -18,7 +18,7 @@ Public Class TextExport : Implements ISAFImportExportNET
     Private TempFile As String
     Const TEMPFILECONST As String = "SAFTextTemp"
 
-Const efpLinkMask As ctlExcel.enuFPickerFlags = CType(&H7000, ctlExcel.enuFPickerFlags)
+Const efpLinkMask As ctlExcel.enuFPickerFlags = &H7000
 
 Dim mFlags As ctlExcel.enuFPickerFlags
 
@@ -98,7 +98,7 @@ Public RObject As ISAFObject
         Dim sText As String
         Dim ExportLine As String
         Dim RowLine As String
-        Dim RowName As String
+        Dim sTableName As String
         Dim groupby As String
         Dim ke As String
         Dim minKey As Integer
@@ -106,12 +106,12 @@ Public RObject As ISAFObject
         Dim oSAFParams As ISAFParams
         Dim oServer As ISAFServer
         Dim SearchStr As String
-        Dim sRowType As String
-        Dim x4 As SAFSBEproxy
+        Dim sOldFilter As String
+        Dim SBEproxy As SAFSBEproxy
         Dim oDataObject As ISAFObject
         Dim eRecordSet As ISAFObject
 
-        Dim sConst As String
+        Dim sortField As String
         Dim percperrec As Double
         Dim percnumber As Integer
         Dim ErrNumber As Integer
@@ -130,13 +130,9 @@ Public RObject As ISAFObject
             isBPSTATEMENT = True
         End If
 
-        x4 = SAFServFunctions.ParamsValue(me_Properties, "SBEProxy")
+        SBEproxy = SAFServFunctions.ParamsValue(me_Properties, "SBEProxy")
 
-        If IsReference(Selection) Then
-            me_Selection = Selection
-        Else
-            me_Selection = Selection
-        End If
+        me_Selection = Selection
 
         me_FileName = FileName
 
@@ -173,27 +169,27 @@ Public RObject As ISAFObject
         ' field.
         If SAFObject.SAFType <> RowObject.SAFType Then
             RowOrder = ""
-            If x4.DataObject(mRowObjectType) Is Nothing Then
+            If SBEproxy.DataObject(mRowObjectType) Is Nothing Then
                 ROrder = CType(SAFObject.Field(mRowObjectType), ISAFObject).Order
             Else
-                oDataObject = x4.DataObject(mRowObjectType)
+                oDataObject = SBEproxy.DataObject(mRowObjectType)
                 ROrder = oDataObject.Order
             End If
         End If
 
         If Not RObject Is Nothing Then
             If SAFObject.SAFType <> RowObject.SAFType Then
-                If x4.DataObject(mRObjectType) Is Nothing Then
+                If SBEproxy.DataObject(mRObjectType) Is Nothing Then
                     RRowOrder = CType(CType(SAFObject.Field(mRowObjectType), ISAFObject).Field(mRObjectType), ISAFObject).Order
                 Else
-                    oDataObject = x4.DataObject(mRObjectType)
+                    oDataObject = SBEproxy.DataObject(mRObjectType)
                     RRowOrder = oDataObject.Order
                 End If
             Else
-                If x4.DataObject(mRObjectType) Is Nothing Then
+                If SBEproxy.DataObject(mRObjectType) Is Nothing Then
                     RRowOrder = CType(SAFObject.Field(mRObjectType), ISAFObject).Order
                 Else
-                    oDataObject = x4.DataObject(mRObjectType)
+                    oDataObject = SBEproxy.DataObject(mRObjectType)
                     RRowOrder = oDataObject.Order
                 End If
             End If
@@ -313,14 +309,14 @@ Public RObject As ISAFObject
             If Not wFrm.Canceled Then
 
                 If wFrm.Filter <> "" AndAlso wFrm.chkFilter.Checked Then
-                    sRowType = RowObject.Filter
+                    sOldFilter = RowObject.Filter
                     On Error Resume Next
                     ' A filter that raises an error is undone, the previous filter is restored,
                     ' FilterFailed is set and the user is told.
                     RowObject.Filter = wFrm.Filter
                     If Err.Number <> 0 Then
                         FilterFailed = True
-                        RowObject.Filter = sRowType
+                        RowObject.Filter = sOldFilter
                         mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.msg_InvalidFilter), SAFMsgBoxStyle.vbExclamation, "", "", 0)
                     End If
                     On Error GoTo Err_handler
@@ -602,14 +598,14 @@ Public RObject As ISAFObject
                     sSourceValue = Join(a1, ",")
 
                     SearchStr = Trim(SAFServFunctions.ParamsValue(oSAFParams, "Where"))
-                    RowName = SAFServFunctions.ParamsValue(oSAFParams, "From")
+                    sTableName = SAFServFunctions.ParamsValue(oSAFParams, "From")
                     groupby = " group by " & groupby
                 Else
                     mCallback.MsgBox(1, UIStrings.SStr(UIStrings.safStrings.str_SQLError), SAFMsgBoxStyle.vbExclamation, "", "", 0)
                     GoTo Exit_Now
                 End If
 
-                mSQL = "select " + sSourceValue + " from " + RowName
+                mSQL = "select " + sSourceValue + " from " + sTableName
 
                 If SearchStr <> "" Then
                     ' The returned where clause may begin with AND. "AND x=1" becomes " x=1". The
@@ -628,12 +624,12 @@ Public RObject As ISAFObject
                     Dim sortStr As String
                     sortStr = ""
                     PrintCount = 0
-                    For Each sConst In lSortOrd.Keys
+                    For Each sortField In lSortOrd.Keys
                         ' Plus binds tighter than ampersand here, so minKey and PrintCount are
                         ' added as numbers before being appended. Keys "Name desc" then "ID" with
                         ' minKey 5 build ",5 desc,6".
                         sortStr = sortStr + "," & minKey + PrintCount
-                        If lSortOrd(sConst) = 1 Then
+                        If lSortOrd(sortField) = 1 Then
                             sortStr = sortStr + " desc"
                         End If
                         PrintCount = PrintCount + 1
@@ -678,8 +674,8 @@ Public RObject As ISAFObject
                 PrintLine(intFileNum, RowLine)
             End If
 
-            Dim CheckVal1 As Integer
-            Dim CheckVal2 As Integer
+            Dim LastID As Integer
+            Dim NextID As Integer
 
             While Not .EOF
                 ExportText = ""
@@ -733,11 +729,11 @@ Public RObject As ISAFObject
                     GoTo Exit_Now
                 End If
                 ' F0 holds ID. OverFlow is reset whenever the next record has a different ID.
-                CheckVal1 = .Field("F0")
+                LastID = .Field("F0")
                 .NextRec()
 
-                CheckVal2 = .Field("F0")
-                If CheckVal1 <> CheckVal2 Then
+                NextID = .Field("F0")
+                If LastID <> NextID Then
                     OverFlow = False
                 End If
                 If Right(ExportText, 1) = Separator Then
@@ -864,7 +860,7 @@ Err_handler:
         SAFServFunctions.ParamsValue(me_Properties, "ErrResponse") = "Ask"
     End Sub
 
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         ' Remove reference from options
 
         me_Properties = Nothing
