@@ -43,7 +43,7 @@ Public Class ExcelExport
     Private uc As ctlExcel
     Private TempFile As String
     Private Const TEMPFILECONST As String = "SAFExcelTemp"
-    Private Const efpLinkMask As ctlExcel.enuFPickerFlags = CType(28672, ctlExcel.enuFPickerFlags)
+    Private Const efpLinkMask As ctlExcel.enuFPickerFlags = &H7000
     Private mFlags As ctlExcel.enuFPickerFlags
     Private TickCount As Integer
 
@@ -74,7 +74,7 @@ Public Class ExcelExport
         Dim isRowObject As Boolean
         Dim Sheets As List(Of String)
         Dim NewSheetName As String
-        Dim TimeErr As Boolean
+        Dim HasTableComment As Boolean
         Dim LastLine As Integer, NextLine As Integer, HeaderRows As Integer, nFields As Integer
         Dim objParams As ISAFParams
         Dim oDataObj As ISAFObject
@@ -118,7 +118,7 @@ Public Class ExcelExport
 
 
         If Right(me_FileName, 5) = ".xlsx" Then
-            TempFile = TempPath & "SAFExcelTemp" & ".xlsx"
+            TempFile = TempPath & TEMPFILECONST & ".xlsx"
         Else
             mCallback.MsgBox(1, SStr(safStrings.msg_XLSNotSupported), SAFMsgBoxStyle.msMsgCritical, "", "", 0)
             GoTo Exit_
@@ -253,10 +253,10 @@ Public Class ExcelExport
                 'Se exite ReportTemplate
                 If Left(GetExcelComment(1, 1), 6) = "TABLE=" Then
                     If Err.Number = 0 Then
-                        TimeErr = True
+                        HasTableComment = True
                         sReturn = Split(GetExcelComment(1, 1), vbLf)
                         If Mid(sReturn(0), 7) <> mRowObjectType Then
-                            TimeErr = False
+                            HasTableComment = False
                             GoTo Exit_Loop
                         End If
                     End If
@@ -270,7 +270,7 @@ Nextr:
                 On Error Resume Next
                 If InStr(1, GetExcelComment(1, r), "Filter=", vbTextCompare) = 0 Then
                     If Err.Number = 0 Then
-                        If TimeErr Then
+                        If HasTableComment Then
                             j = True
                             sReturn = Split(GetExcelComment(1, r), vbLf)
                             For i = 0 To UBound(sReturn)
@@ -911,7 +911,7 @@ Error_:
         ParamsValue(me_Properties, "MultiIndex") = True
     End Sub
 
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         me_Properties = Nothing
         uc = Nothing
         TerminateExcel()
