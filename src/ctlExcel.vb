@@ -247,7 +247,7 @@ CreateError:
 
     End Function
 
-    Private Sub AddNodes(Optional ByVal Parent_Renamed As String = "", Optional ByVal Expanded As Boolean = True)
+    Private Sub AddNodes(Optional ByVal ParentKey As String = "", Optional ByVal Expanded As Boolean = True)
         On Error GoTo ErrorAdd
         Dim fields As SAFTypeLibNET.ISAFFields
         Dim f As SAFTypeLibNET.ISAFField
@@ -269,15 +269,15 @@ CreateError:
         ' Option Compare Text makes this and every other string = comparison in this file ignore
         ' case. ".Root" therefore also matches the ".root" key of the empty root, whose children
         ' resolve against DataOB itself.
-        If Parent_Renamed = "" Or Parent_Renamed = ".Root" Then
+        If ParentKey = "" Or ParentKey = ".Root" Then
             tmpOB = mDataOB
             depth = 0
         Else
             ' Depth is the number of dot-separated parts: "ADDRESS" gives 1, and "ADDRESS.COUNTRY"
             ' gives 2 (UBound 1, plus 1).
-            depth = UBound(Split(Parent_Renamed, ".")) + 1
+            depth = UBound(Split(ParentKey, ".")) + 1
             If depth > 1 Then
-                ObName = Parent_Renamed
+                ObName = ParentKey
                 LocalOB = mDataOB
                 Do While InStr(ObName, ".") > 0
                     LocalOB = LocalOB.Field(Translate(ObName, SAFLang, SAFLanguageEnum.laCurrent, 1))
@@ -286,7 +286,7 @@ CreateError:
                 tmpOB = LocalOB.Field(ObName)
                 LocalOB = Nothing
             Else
-                tmpOB = mDataOB.Field(Translate(Parent_Renamed, SAFLang))
+                tmpOB = mDataOB.Field(Translate(ParentKey, SAFLang))
             End If
         End If
         fields = tmpOB.fields
@@ -394,19 +394,19 @@ CreateError:
             With f
                 If .ftype <> ftMemo Then
 
-                    Call AddNode(tmpDesc, KeyField, 0, Parent_Renamed)
+                    Call AddNode(tmpDesc, KeyField, 0, ParentKey)
 
                 ElseIf ((.ftype = ftMemo) _
                         And ((.LinkAttributes And mFlags And efpLinkMask) <> 0) _
                         And Not CBool(.Attributes(ISAFFieldAttributeEnum.faHidden)) And Not CBool(.Attributes(ISAFFieldAttributeEnum.faSystem))) Then
-                    tmpNode = AddNode(tmpDesc, KeyField, .LinkAttributes, Parent_Renamed)
+                    tmpNode = AddNode(tmpDesc, KeyField, .LinkAttributes, ParentKey)
                     ' The "(empty)" child tagged "NoField" only makes the folder show an expand
                     ' sign. AfterExpand clears it and loads the real fields while the tag is still
                     ' FolderNotExp.
                     AddNode("(empty)", KeyField, .LinkAttributes, tmpNode.Name).Tag = "NoField"
                 ElseIf Not RObject Is Nothing Then
                     If (.Name = RObject.SAFType) Then
-                        tmpNode = AddNode(tmpDesc, KeyField, .LinkAttributes, Parent_Renamed)
+                        tmpNode = AddNode(tmpDesc, KeyField, .LinkAttributes, ParentKey)
                         AddNode("(empty)", KeyField, .LinkAttributes, tmpNode.Name).Tag = "NoField"
                     End If
                 End If
@@ -416,8 +416,8 @@ CreateError:
         tmpOB = Nothing
         fields = Nothing
         If Expanded Then
-            If Parent_Renamed <> "" Then
-                Dim rNodes() As TreeNode = treeStruc.Nodes.Find(Parent_Renamed, True)
+            If ParentKey <> "" Then
+                Dim rNodes() As TreeNode = treeStruc.Nodes.Find(ParentKey, True)
                 If Not rNodes Is Nothing Then rNodes(0).Expand()
             End If
         End If
@@ -428,7 +428,7 @@ ErrorAdd:
     End Sub
 
     Private Function AddNode(ByVal Item As String, ByVal KeyValue As String, _
-                      Optional ByVal linkAttr As Integer = 0, Optional ByVal Parent_Renamed As String = "") As TreeNode
+                      Optional ByVal linkAttr As Integer = 0, Optional ByVal ParentKey As String = "") As TreeNode
         Dim k As String
         Dim ImgKey As String
         Dim SelectedImg As String
@@ -450,21 +450,21 @@ ErrorAdd:
                 SelectedImg = "item"
                 tagVal = "Field"
         End Select
-        If (Parent_Renamed = "") Then
+        If (ParentKey = "") Then
             AddNode = treeStruc.Nodes.Add(KeyValue, Item, ImgKey)
-        ElseIf (Parent_Renamed = xRootKey) Then
+        ElseIf (ParentKey = xRootKey) Then
             ' Children of the empty root keep the bare field name as key, with no ".root." prefix,
             ' so their paths resolve from DataOB just like top-level nodes.
-            AddNode = treeStruc.Nodes.Find(Parent_Renamed, True)(0).Nodes.Add(KeyValue, Item, ImgKey)
+            AddNode = treeStruc.Nodes.Find(ParentKey, True)(0).Nodes.Add(KeyValue, Item, ImgKey)
         Else
             If (Item = "") Then
                 k = ""
             Else
                 ' Node keys are full dotted paths, e.g. "ADDRESS.COUNTRY". AddNodes, the list Tag
                 ' and ListItemTag all rely on this.
-                k = Parent_Renamed & "." & KeyValue
+                k = ParentKey & "." & KeyValue
             End If
-            AddNode = treeStruc.Nodes.Find(Parent_Renamed, True)(0).Nodes.Add(k, Item, ImgKey)
+            AddNode = treeStruc.Nodes.Find(ParentKey, True)(0).Nodes.Add(k, Item, ImgKey)
         End If
         With AddNode
             .SelectedImageKey = SelectedImg
@@ -734,13 +734,13 @@ DelErr:
     End Function
     ''' <summary>
     ''' Each row carries the dotted path in Tag and the display name in Text (the translated path
-    ''' when Name is empty), then the value (the path when empty) and the format. mList starts with
-    ''' 101 slots, indices 0 to 100.
+    ''' when DisplayName is empty), then the value (the path when empty) and the format. mList
+    ''' starts with 101 slots, indices 0 to 100.
     ''' </summary>
-    Public Sub AddToList(ByVal str_Renamed As String,
-                          Optional ByVal Name_Renamed As String = "",
+    Public Sub AddToList(ByVal FieldPath As String,
+                          Optional ByVal DisplayName As String = "",
                           Optional ByVal Value As String = "",
-                          Optional ByVal Format_Renamed As String = "")
+                          Optional ByVal FieldFormat As String = "")
         On Error Resume Next
         Dim tmpItem As ListViewItem
         mListIndex = mListIndex + 1
@@ -748,24 +748,24 @@ DelErr:
         If mListIndex > UBound(mList) Then
             ReDim Preserve mList(UBound(mList) + 5)
         End If
-        If Name_Renamed <> "" Then
-            tmpItem = lvwList.Items.Add(Name_Renamed)
+        If DisplayName <> "" Then
+            tmpItem = lvwList.Items.Add(DisplayName)
         Else
-            tmpItem = lvwList.Items.Add(Translate(str_Renamed, , SAFLang))
+            tmpItem = lvwList.Items.Add(Translate(FieldPath, , SAFLang))
         End If
-        tmpItem.Tag = str_Renamed
+        tmpItem.Tag = FieldPath
 
         If Value <> "" Then
             tmpItem.SubItems.Add(Value)
         Else
-            tmpItem.SubItems.Add(str_Renamed)
+            tmpItem.SubItems.Add(FieldPath)
         End If
-        If Len(Format_Renamed) > 0 Then
-            tmpItem.SubItems.Add(Format_Renamed)
+        If Len(FieldFormat) > 0 Then
+            tmpItem.SubItems.Add(FieldFormat)
         Else
             tmpItem.SubItems.Add("")
         End If
-        mList(mListIndex) = str_Renamed
+        mList(mListIndex) = FieldPath
     End Sub
     Public Sub ClearList()
         ReDim mList(100)
