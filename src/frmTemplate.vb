@@ -97,8 +97,7 @@ Friend Class frmTemplate
 			Else
 				
 				mbResult = mCallback.MsgBox(1, SStr(safStrings.msg_DeleteQuestion), SAFMsgBoxStyle.vbYesNo + SAFMsgBoxStyle.vbQuestion, "", "", 0)
-				' A No leaves the record untouched; the list is still refreshed at
-				' aSafExit.
+				' A No leaves the record untouched; the list is still refreshed at aSafExit.
 				If mbResult = SAFMsgBoxResult.vbNo Then GoTo aSafExit
 				tOB.Delete()
 				
